@@ -8,7 +8,7 @@ Partial Public Class FRM_Live
 
     Private WithEvents NotifyIcon As NotifyIcon
     Private mSmileIcon As New Icon(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\" & "Live.ico")
-    Private mMenuItems(0) As MenuItem
+    Private mMenuItems(2) As MenuItem
     Private NumeroCount As Integer = 1
 
     Sub New()
@@ -83,8 +83,10 @@ Partial Public Class FRM_Live
             'You must associate an icon to be be able to show it.
             NotifyIcon.Text = "Live (Sellerio.net)"
             NotifyIcon.Visible = True
-            ' The tray menu has only Reenviar, which just shows a message.
+            ' The tray menu: Reenviar, which just shows a message, then show the window and leave Live.
             mMenuItems(0) = New MenuItem("&Reenviar", AddressOf CupomReenvio)
+            mMenuItems(1) = New MenuItem("&Mostrar", AddressOf ShowFormSelect)
+            mMenuItems(2) = New MenuItem("&Sair", AddressOf ExitSelect)
             Dim NotifyIconMenu As New ContextMenu(mMenuItems)
             NotifyIcon.ContextMenu = NotifyIconMenu
 
