@@ -27,6 +27,8 @@ Module Ajuda
         Tempo_Live = "30000"
         ComCLS.arqConfig = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Live.ini")
         Assert.True(ComCLS.ConfiguracaoTeltaBex(False))
+        ' Under Mono the test's domain reads no appSettings, so the URL that Live.exe.config gives the client is set here.
+        ComLive.Url = System.Configuration.ConfigurationManager.OpenExeConfiguration(GetType(FRM_Live).Assembly.Location).AppSettings.Settings("URL").Value
         Return f
     End Function
 

@@ -133,9 +133,11 @@ Namespace ClassesSelleRioNet
 
         ''' <summary>The file's whole text, "" when it does not exist.</summary>
         Public Function ReaderFileIO(ByVal Arquivo As String, ByVal Mensagem As Boolean) As String
+            ' Opened rather than tested with File.Exists, which does not map Windows paths under Mono's MONO_IOMAP.
             Try
-                If Not File.Exists(Arquivo) Then Return ""
                 Return File.ReadAllText(Arquivo)
+            Catch ex As FileNotFoundException
+                Return ""
             Catch ex As Exception
                 If Mensagem Then MsgBox(ex.Message, MsgBoxStyle.Critical, paf_nome)
                 Return ""
