@@ -24,17 +24,14 @@ Namespace ClassesSelleRioNet
 
             ''' <summary>Locks the file for the life of the process; False when another process holds it.</summary>
             Public Shared Function tranca(ByVal Arquivo As String) As Boolean
+                Dim fs As FileStream = Nothing
                 Try
-                    Dim fs As New FileStream(Arquivo, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
-                    Try
-                        fs.Lock(0, 1)
-                    Catch ex As IOException
-                        fs.Dispose()
-                        Return False
-                    End Try
+                    fs = New FileStream(Arquivo, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+                    fs.Lock(0, 1)
                     Travas.Add(fs)
                     Return True
                 Catch ex As Exception
+                    If fs IsNot Nothing Then fs.Dispose()
                     Return False
                 End Try
             End Function
