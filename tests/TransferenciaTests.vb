@@ -42,6 +42,8 @@ Public Class TransferenciaTests
             Assert.True(CBool(Tabela(Caixa(f), "SELECT [Live] FROM [Caixa Local]").Rows(0)(0)))
             Assert.Empty(Tabela(ComCLS.ConexaoDados, "SELECT * FROM [Live]").Rows)
         End Using
+        ' With no URL setting the user and password go to the service's default endpoint, over HTTPS.
+        Assert.StartsWith("https://", New Global.Live.Live.Service.Live().Url)
     End Sub
 
     <Fact>

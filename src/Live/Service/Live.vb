@@ -20,7 +20,7 @@ Namespace Live.Service
             If (Not (urlSetting) Is Nothing) Then
                 Me.Url = String.Concat(urlSetting, "")
             Else
-                Me.Url = "http://www.restaurant-service.example/Live/Service/Live.asmx"
+                Me.Url = "https://www.restaurant-service.example/Live/Service/Live.asmx"
             End If
         End Sub
         
