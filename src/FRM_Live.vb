@@ -7,7 +7,7 @@ Partial Public Class FRM_Live
     End Sub
 
     Private WithEvents NotifyIcon As NotifyIcon
-    Private mSmileIcon As New Icon(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\" & "Live.ico")
+    Private mLiveIcon As New Icon(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\Live.ico")
     Private mMenuItems(2) As MenuItem
     Private NumeroCount As Integer = 1
 
@@ -79,7 +79,7 @@ Partial Public Class FRM_Live
     Private Sub Initializenotifyicon()
         Try
             NotifyIcon = New NotifyIcon
-            NotifyIcon.Icon = mSmileIcon
+            NotifyIcon.Icon = mLiveIcon
             'You must associate an icon to be be able to show it.
             NotifyIcon.Text = "Live (Sellerio.net)"
             NotifyIcon.Visible = True

@@ -16,7 +16,7 @@ Module Ajuda
         GetType(Form).GetConstructor(Type.EmptyTypes).Invoke(f, Nothing)
         AddHandler f.Load, CType([Delegate].CreateDelegate(GetType(EventHandler), f, Metodo("FRM_Live_Load")), EventHandler)
         AddHandler f.Closing, CType([Delegate].CreateDelegate(GetType(CancelEventHandler), f, Metodo("FRM_Live_Closing")), CancelEventHandler)
-        Campo(f, "mSmileIcon", New Icon(IO.Path.GetDirectoryName(GetType(FRM_Live).Assembly.Location) & "\" & "Live.ico"))
+        Campo(f, "mLiveIcon", New Icon(IO.Path.GetDirectoryName(GetType(FRM_Live).Assembly.Location) & "\Live.ico"))
         Campo(f, "mMenuItems", New MenuItem(2) {})
         Campo(f, "NumeroCount", 1)
         Chama(f, "InitializeComponent")
