@@ -280,7 +280,7 @@ Partial Public Class FRM_Live
         Call TempoOFF(True)
         Try
             Dim dsCaixa As DataSet
-            Dim dataSetX As DataSet
+            Dim dsCupom As DataSet
             Dim Contador As Integer
             Dim TableComp As Boolean = False
 
@@ -350,7 +350,7 @@ Partial Public Class FRM_Live
 
 
                     ' Remonta a stringquery para buscar os dados a serem transferidos
-                    If Not RetornaConsulta(dataSetX, StringConexao(CStr(dsCaixa.Tables(0).Rows(Contador)("Nome Computador")), TableComp), FrmQuery(dsCaixa.Tables(0).Rows(Contador)("Nº Cupom"), _
+                    If Not RetornaConsulta(dsCupom, StringConexao(CStr(dsCaixa.Tables(0).Rows(Contador)("Nome Computador")), TableComp), FrmQuery(dsCaixa.Tables(0).Rows(Contador)("Nº Cupom"), _
                         dsCaixa.Tables(0).Rows(Contador)("Data Caixa"), CBool(dsCaixa.Tables(0).Rows(Contador)("Cancelado")), _
                         dsCaixa.Tables(0).Rows(Contador)("Nº Caixa"), dsCaixa.Tables(0).Rows(Contador)("Nº Loja"), TableComp)) Then
                         frmLive = False
@@ -361,21 +361,21 @@ Partial Public Class FRM_Live
                     ' Table 6 is the summary select that FrmQuery always appends last, after six
                     ' per-receipt selects in either branch. If it comes back empty, the whole run
                     ' stops and the remaining queued receipts wait for the next tick.
-                    If dataSetX.Tables(6).Rows.Count = 0 Then
+                    If dsCupom.Tables(6).Rows.Count = 0 Then
                         frmLive = False
                         Exit Function
                     End If
                     logLive("1.4.1.7")
 
                     ' Se for um cupom de cancelamento roda a rotina inversa de remoção dos dados
-                    If Not ComLive.TablesCupomGeral(dataSetX, ComCLS.ConfigLicenca, CBool(dsCaixa.Tables(0).Rows(Contador)("Cancelado")), _
+                    If Not ComLive.TablesCupomGeral(dsCupom, ComCLS.ConfigLicenca, CBool(dsCaixa.Tables(0).Rows(Contador)("Cancelado")), _
                         User_Live, Pass_Live, ComCLS.ConfigVersao, ComCLS.ConfigRelease, ComCLS.ConfigLoja) Then
                         frmLive = False
                         Exit Function
                     End If
                     logLive("1.4.1.8")
 
-                    If Not ZeraConsulta(dataSetX) Then frmLive = False : Exit Function
+                    If Not ZeraConsulta(dsCupom) Then frmLive = False : Exit Function
                     logLive("1.4.1.9")
 
                     ' Uma vez transferido o registro, atualiza o registro de live para coletar os dados
