@@ -150,7 +150,7 @@ Module Modulo
             If (Not IsDate(Campo)) Then Return "null"
             If (CDate(Campo) < DateValue("01/01/1900")) Then Return "null"
             ' Month and day are not zero-padded here, unlike C_hourCampo.
-            Return "'" & "" & CStr(CDate(Campo).Year) & "-" & CStr(CDate(Campo).Month) & "-" & CStr(CDate(Campo).Day) & "" & "'"
+            Return "'" & CDate(Campo).Year & "-" & CDate(Campo).Month & "-" & CDate(Campo).Day & "'"
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -165,10 +165,10 @@ Module Modulo
             ' is appended to the date.
             If Campo.Length > 10 Then
                 'Monta a Hora
-                Return "'" & "" & CStr(CDate(Campo).Year) & "-" & CDate(Campo).Month.ToString("00") & "-" & CDate(Campo).Day.ToString("00") & "" & Space(1) & "" & CDate(Campo).Hour.ToString("00") & ":" & CDate(Campo).Minute.ToString("00") & ":" & CDate(Campo).Second.ToString("00") & "" & "'"
+                Return "'" & CDate(Campo).Year & "-" & CDate(Campo).Month.ToString("00") & "-" & CDate(Campo).Day.ToString("00") & Space(1) & CDate(Campo).Hour.ToString("00") & ":" & CDate(Campo).Minute.ToString("00") & ":" & CDate(Campo).Second.ToString("00") & "'"
             Else
                 'Monta a Data
-                Return "'" & "" & CStr(CDate(Campo).Year) & "-" & CDate(Campo).Month.ToString("00") & "-" & CDate(Campo).Day.ToString("00") & "" & Space(1) & "" & Now.ToLongTimeString & "" & "'"
+                Return "'" & CDate(Campo).Year & "-" & CDate(Campo).Month.ToString("00") & "-" & CDate(Campo).Day.ToString("00") & Space(1) & Now.ToLongTimeString & "'"
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
