@@ -112,8 +112,8 @@ Module Modulo
             If (Campo = Nothing) Then Return "''"
             If (Campo = "") Then Return "''"
             Campo = Replace(Campo, "'", "")
-            Campo = Replace(Campo, Chr(0), "")
-            Campo = Replace(Campo, Chr(34), "") 'Retira a aspas do Texto.
+            Campo = Replace(Campo, vbNullChar, "")
+            Campo = Replace(Campo, ControlChars.Quote, "") 'Retira a aspas do Texto.
             Return "'" & Convert.ToString(Campo).ToUpper & "'"
         Catch ex As Exception
             MsgBox(ex.Message)
