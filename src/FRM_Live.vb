@@ -80,7 +80,7 @@ Partial Public Class FRM_Live
         Try
             NotifyIcon = New NotifyIcon
             NotifyIcon.Icon = mLiveIcon
-            'You must associate an icon to be be able to show it.
+            'You must associate an icon to be able to show it.
             NotifyIcon.Text = "Live (Sellerio.net)"
             NotifyIcon.Visible = True
             ' The tray menu: Reenviar, which just shows a message, then show the window and leave Live.
